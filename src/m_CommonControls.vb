@@ -64,6 +64,13 @@ Friend Module m_CommonControls
 
 #Region "Functions for custom drawing"
 
+    Public Structure RECT
+        Public Left As Integer
+        Public Top As Integer
+        Public Right As Integer
+        Public Bottom As Integer
+    End Structure
+
     ''' <summary>
     ''' Field order and the pointer-sized members mirror the native header, so the layout holds in
     ''' both 32-bit and 64-bit processes. Dim fields in a Structure are Public.
@@ -241,6 +248,25 @@ Friend Module m_CommonControls
 #End Region
 
 #Region "APIs functions used to manipulate the WindowStyleEx property"
+
+    Public Enum GWL As Integer
+        GWL_EXSTYLE = -20
+    End Enum
+
+    Public Enum SWP As Integer
+        SWP_NOSIZE = &H1
+        SWP_NOMOVE = &H2
+        SWP_NOZORDER = &H4
+        SWP_FRAMECHANGED = &H20
+        SWP_NOOWNERZORDER = &H200
+        SWP_NOREPOSITION = &H200
+    End Enum
+
+    Public Declare Function GetWindowLong Lib "user32" Alias "GetWindowLongW" (ByVal hWnd As IntPtr, ByVal nIndex As Integer) As Integer
+
+    Public Declare Function SetWindowLong Lib "user32" Alias "SetWindowLongW" (ByVal hWnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
+
+    Public Declare Function SetWindowPos Lib "user32" (ByVal hWnd As IntPtr, ByVal hWndInsertAfter As IntPtr, ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal uFlags As Integer) As Boolean
 
     ''' <summary>
     ''' The W entry point is bound, so the class and window names marshal as UTF-16.

@@ -1,6 +1,8 @@
 #Region "'Imports' directives"
 
 Imports System.ComponentModel
+Imports Microsoft.Win32
+Imports Microsoft.Win32.SafeHandles
 #End Region
 
 ''' <summary>
@@ -16,6 +18,53 @@ Friend Module m_CommonFunctions
     Public Declare Unicode Function LoadLibrary Lib "kernel32" Alias "LoadLibraryW" (ByVal lpFileName As String) As IntPtr
 
     Public Declare Unicode Function GetModuleFileName Lib "kernel32" Alias "GetModuleFileNameW" (ByVal hModule As IntPtr, ByVal lpFileName As String, ByVal nSize As Integer) As Integer
+
+#End Region
+
+#Region "API Functions used to reach the real System32 from a 32-bit process"
+
+    Public Declare Function Wow64DisableWow64FsRedirection Lib "kernel32" (ByRef OldValue As IntPtr) As Boolean
+
+    Public Declare Function Wow64RevertWow64FsRedirection Lib "kernel32" (ByVal OldValue As IntPtr) As Boolean
+
+#End Region
+
+#Region "Functions used to describe the system"
+
+    Public Function Is64bit() As Boolean
+        Return Environment.Is64BitOperatingSystem
+    End Function
+
+    Public Function GetWinVersionExtended() As String
+        Return My.Computer.Info.OSFullName & " " & Environment.OSVersion.Version.ToString
+    End Function
+
+#End Region
+
+#Region "Functions used to read the registry"
+
+    Public Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As IntPtr) As Integer
+
+    ''' <summary>
+    ''' Returns the value ValueName of SubKey under the open key hKey as a string, or DefaultValue
+    ''' when the key or the value can't be read. bView64 or bView32 reads the 64-bit or the 32-bit
+    ''' registry view; hKey stays open.
+    ''' </summary>
+    Public Function GetRegValue(ByVal hKey As IntPtr, ByVal SubKey As String, ByVal ValueName As String, ByVal DefaultValue As String, ByVal bView64 As Boolean, ByVal bView32 As Boolean) As String
+        Dim View As RegistryView = RegistryView.Default
+        If bView64 Then
+            View = RegistryView.Registry64
+        ElseIf bView32 Then
+            View = RegistryView.Registry32
+        End If
+        Try
+            Using Key As RegistryKey = RegistryKey.FromHandle(New SafeRegistryHandle(hKey, False), View).OpenSubKey(SubKey)
+                If Key IsNot Nothing Then Return CStr(Key.GetValue(ValueName, DefaultValue))
+            End Using
+        Catch
+        End Try
+        Return DefaultValue
+    End Function
 
 #End Region
 

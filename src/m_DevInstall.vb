@@ -56,7 +56,7 @@ Friend Module m_DevInstall
 
     Public Declare Function SetupDiEnumDeviceInfo Lib "setupapi.dll" (ByVal DeviceInfoSet As IntPtr, ByVal MemberIndex As Integer, ByRef DeviceInfoData As SP_DEVINFO_DATA) As Boolean
 
-    Public Declare Unicode Function SetupDiGetClassDevs Lib "setupapi.dll" Alias "SetupDiGetClassDevsW" (ByRef ClassGuid As System.Guid, ByVal Enumerator As String, ByVal hWndParent As IntPtr, ByVal flags As Integer) As IntPtr
+    Public Declare Unicode Function SetupDiGetClassDevs Lib "setupapi.dll" Alias "SetupDiGetClassDevsW" (ByRef ClassGuid As System.Guid, <MarshalAs(UnmanagedType.LPWStr)> ByVal Enumerator As String, ByVal hWndParent As IntPtr, ByVal flags As Integer) As IntPtr
 
     Public Declare Unicode Function SetupDiGetDeviceInstanceId Lib "setupapi.dll" Alias "SetupDiGetDeviceInstanceIdW" (ByVal DeviceInfoSet As IntPtr, ByRef DeviceInfoData As SP_DEVINFO_DATA, ByVal DeviceInstanceId As String, ByVal DeviceInstanceIdSize As Integer, Optional ByRef RequiredSize As Integer = 0) As Boolean
 
