@@ -84,7 +84,12 @@ Friend Module m_Authorization
 
     Public Declare Unicode Function LookupAccountSid Lib "advapi32.dll" Alias "LookupAccountSidW" (<MarshalAs(UnmanagedType.LPWStr)> ByVal lpSystemName As String, ByVal Sid As IntPtr, ByVal Name As String, ByRef cchName As Integer, ByVal ReferencedDomainName As String, ByRef cchReferencedDomainName As Integer, ByRef peUse As Integer) As Boolean
 
-    Public Declare Unicode Function LookupAccountName Lib "advapi32.dll" Alias "LookupAccountNameW" (<MarshalAs(UnmanagedType.LPWStr)> ByVal lpSystemName As String, ByVal lpAccountName As String, ByVal Sid As IntPtr, ByRef cbSid As Integer, ByVal ReferencedDomainName As String, ByRef cchReferencedDomainName As Integer, ByRef peUse As Integer) As Boolean
+    ''' <summary>
+    ''' lpAccountName is only read, so it is passed as a plain wide string: a by-ref VB string is
+    ''' copied back after the call, which Mono does by its length in characters and fails on a
+    ''' localized name.
+    ''' </summary>
+    Public Declare Unicode Function LookupAccountName Lib "advapi32.dll" Alias "LookupAccountNameW" (<MarshalAs(UnmanagedType.LPWStr)> ByVal lpSystemName As String, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpAccountName As String, ByVal Sid As IntPtr, ByRef cbSid As Integer, ByVal ReferencedDomainName As String, ByRef cchReferencedDomainName As Integer, ByRef peUse As Integer) As Boolean
 
     Public Declare Unicode Function GetNamedSecurityInfo Lib "advapi32.dll" Alias "GetNamedSecurityInfoW" (ByVal pObjectName As String, ByVal ObjectType As SE_OBJECT_TYPE, ByVal SecurityInfo As Integer, ByRef ppsidOwner As IntPtr, ByRef ppsidGroup As IntPtr, ByRef ppDacl As IntPtr, ByRef ppSacl As IntPtr, ByRef ppSecurityDescriptor As IntPtr) As Integer
 

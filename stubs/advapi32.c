@@ -8,6 +8,7 @@
 #include <stdlib.h>
 #include <string.h>
 #include <strings.h>
+#include <iconv.h>
 #include <unistd.h>
 #include "win32.h"
 
@@ -253,16 +254,24 @@ BOOL LookupAccountSidW(const void *lpSystemName, const char *Sid, char *Name, DW
     return 1;
 }
 
-/* lpAccountName is "DOMAIN\NAME", or NAME alone. */
-BOOL LookupAccountNameW(const void *lpSystemName, const char *lpAccountName, char *Sid, DWORD *cbSid,
+/* lpAccountName is "DOMAIN\NAME", or NAME alone, in UTF-16 (the program declares it LPWStr). */
+BOOL LookupAccountNameW(const void *lpSystemName, const unsigned short *lpAccountNameW, char *Sid, DWORD *cbSid,
                         char *ReferencedDomainName, DWORD *cchReferencedDomainName, int *peUse)
 {
     state s;
     record *r = NULL;
-    const char *slash = lpAccountName ? strchr(lpAccountName, '\\') : NULL;
+    char name[1024] = "", *lpAccountName = name, *out = name;
+    size_t in_left = 0, out_left = sizeof(name) - 1;
+    iconv_t utf16 = iconv_open("UTF-8", "UTF-16LE");
+    while (lpAccountNameW && lpAccountNameW[in_left / 2])
+        in_left += 2;
+    iconv(utf16, (char **)&lpAccountNameW, &in_left, &out, &out_left);
+    iconv_close(utf16);
+    *out = '\0';
+    const char *slash = strchr(lpAccountName, '\\');
     (void)lpSystemName;
     state_load(&s);
-    for (int i = 0; lpAccountName && *lpAccountName && i < s.count && !r; i++) {
+    for (int i = 0; *lpAccountName && i < s.count && !r; i++) {
         record *a = &s.records[i];
         if (a->text || a->count < 4 || strcmp(a->field[0], "account") != 0)
             continue;

@@ -11,7 +11,7 @@ Public Class WorkFolder
     Public ReadOnly Messages As New List(Of String)
     Private ReadOnly OldFolder As String = Directory.GetCurrentDirectory()
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-    Private ReadOnly NewFiles() As String = {Path.Combine(Application.StartupPath, "x64\modem.sys"), Path.Combine(Application.StartupPath, "x64", "new.cat"), Path.Combine(Application.StartupPath, "FixModem_log.txt")}
+    Private ReadOnly NewFiles() As String = {Path.Combine(Application.StartupPath, "x64\modem.sys"), Path.Combine(Application.StartupPath, "x64", "new.cat"), Path.Combine(Application.StartupPath, "FixModem_log.txt"), Path.Combine(Application.StartupPath, "modem.sys"), Path.Combine(Application.StartupPath, "new.cat")}
     Private WithEvents Closer As New Timer With {.Interval = 50}
 
     Public Sub New(Optional Administrators As String = "Administrators")
@@ -51,6 +51,14 @@ Public Class WorkFolder
 
     Public Function State() As String
         Return File.ReadAllText("win32.state")
+    End Function
+
+    Public Function Owner() As String
+        Return State().Split(CChar(vbLf)).Single(Function(Line) Line.StartsWith("owner" & vbTab)).Split(CChar(vbTab))(2)
+    End Function
+
+    Public Function Administrators() As String
+        Return State().Split(CChar(vbLf)).Single(Function(Line) Line.StartsWith("ace" & vbTab & "drivers\modem.sys" & vbTab & "S-1-5-32-544" & vbTab)).Split(CChar(vbTab))(3)
     End Function
 
     Private Sub Closer_Tick(sender As Object, e As EventArgs) Handles Closer.Tick
