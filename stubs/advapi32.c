@@ -218,40 +218,46 @@ void *FreeSid(void *pSid)
     return NULL;
 }
 
-/* Copies an answer into the caller's buffer, whose size is in bytes of UTF-8, the form in which
+/* Whether text and its null fit a caller's buffer, whose size is in bytes of UTF-8, the form in which
  * Mono hands the buffer over. */
 static int fits(const char *text, DWORD size)
 {
     return strlen(text) + 1 <= size;
 }
 
+/* Answers a lookup from the account record r (NULL: none matched): its field `first`, the name or
+ * the SID, into Out and its domain into Domain, with the sizes Windows gives back (a SID's counts
+ * its null, a name's doesn't), or ERROR_INSUFFICIENT_BUFFER with the sizes needed. Frees s. */
+static BOOL answer(state *s, record *r, int first, char *Out, DWORD *cbOut, char *Domain, DWORD *cchDomain, int *peUse)
+{
+    int code = !r ? ERROR_NONE_MAPPED
+             : fits(r->field[first], *cbOut) && fits(r->field[2], *cchDomain) ? 0 : ERROR_INSUFFICIENT_BUFFER;
+    if (code == ERROR_INSUFFICIENT_BUFFER) {
+        *cbOut = strlen(r->field[first]) + 1;
+        *cchDomain = strlen(r->field[2]) + 1;
+    } else if (code == 0) {
+        strcpy(Out, r->field[first]);
+        strcpy(Domain, r->field[2]);
+        *cbOut = strlen(Out) + (first == 1);
+        *cchDomain = strlen(Domain);
+        *peUse = strncmp(r->field[1], "S-1-5-32-", 9) == 0 ? SID_TYPE_ALIAS : SID_TYPE_WELL_KNOWN_GROUP;
+    }
+    state_free(s);
+    if (code)
+        return fail(code);
+    errno = 0;
+    return 1;
+}
+
 BOOL LookupAccountSidW(const void *lpSystemName, const char *Sid, char *Name, DWORD *cchName,
                        char *ReferencedDomainName, DWORD *cchReferencedDomainName, int *peUse)
 {
     state s;
-    record *r;
     (void)lpSystemName;
     state_load(&s);
     int i = Sid ? find_record(&s, 0, "account", Sid) : -1;
-    if (i < 0 || s.records[i].count < 4) {
-        state_free(&s);
-        return fail(ERROR_NONE_MAPPED);
-    }
-    r = &s.records[i];
-    if (!fits(r->field[3], *cchName) || !fits(r->field[2], *cchReferencedDomainName)) {
-        *cchName = strlen(r->field[3]) + 1;
-        *cchReferencedDomainName = strlen(r->field[2]) + 1;
-        state_free(&s);
-        return fail(ERROR_INSUFFICIENT_BUFFER);
-    }
-    strcpy(Name, r->field[3]);
-    strcpy(ReferencedDomainName, r->field[2]);
-    *cchName = strlen(Name);
-    *cchReferencedDomainName = strlen(ReferencedDomainName);
-    *peUse = strncmp(Sid, "S-1-5-32-", 9) == 0 ? SID_TYPE_ALIAS : SID_TYPE_WELL_KNOWN_GROUP;
-    state_free(&s);
-    errno = 0;
-    return 1;
+    record *r = i >= 0 && s.records[i].count >= 4 ? &s.records[i] : NULL;
+    return answer(&s, r, 3, Name, cchName, ReferencedDomainName, cchReferencedDomainName, peUse);
 }
 
 /* lpAccountName is "DOMAIN\NAME", or NAME alone, in UTF-16 (the program declares it LPWStr). */
@@ -281,24 +287,7 @@ BOOL LookupAccountNameW(const void *lpSystemName, const unsigned short *lpAccoun
                   : strcasecmp(a->field[3], lpAccountName) == 0)
             r = a;
     }
-    if (!r) {
-        state_free(&s);
-        return fail(ERROR_NONE_MAPPED);
-    }
-    if (!fits(r->field[1], *cbSid) || !fits(r->field[2], *cchReferencedDomainName)) {
-        *cbSid = strlen(r->field[1]) + 1;
-        *cchReferencedDomainName = strlen(r->field[2]) + 1;
-        state_free(&s);
-        return fail(ERROR_INSUFFICIENT_BUFFER);
-    }
-    strcpy(Sid, r->field[1]);
-    strcpy(ReferencedDomainName, r->field[2]);
-    *cbSid = strlen(Sid) + 1;
-    *cchReferencedDomainName = strlen(ReferencedDomainName);
-    *peUse = strncmp(Sid, "S-1-5-32-", 9) == 0 ? SID_TYPE_ALIAS : SID_TYPE_WELL_KNOWN_GROUP;
-    state_free(&s);
-    errno = 0;
-    return 1;
+    return answer(&s, r, 1, Sid, cbSid, ReferencedDomainName, cchReferencedDomainName, peUse);
 }
 
 BOOL OpenProcessToken(void *ProcessHandle, DWORD DesiredAccess, void **TokenHandle)
