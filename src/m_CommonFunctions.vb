@@ -110,16 +110,16 @@ Friend Module m_CommonFunctions
     End Function
 
     ''' <summary>
-    ''' Extracts the high-order dword from the specified long value
+    ''' Extracts the high-order word (bits 16-31) from the specified long value
     ''' </summary>
     ''' <param name="pintValue">Value to test</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function HIWORD64(ByRef pintValue As Long) As Integer
-        If (pintValue And &H80000000) = &H80000000 Then
+        If (pintValue And &H80000000L) = &H80000000L Then
             Return CInt(((pintValue And &H7FFF0000L) \ &H10000L) Or &H8000&)
         Else
-            Return CInt((pintValue And &HFFFF0000) \ &H10000L)
+            Return CInt((pintValue And &HFFFF0000L) \ &H10000L)
         End If
     End Function
 
@@ -131,9 +131,9 @@ Friend Module m_CommonFunctions
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function MAKELONG(ByVal LoWord As Short, ByVal HiWord As Short) As Integer
-        ' HiWord * 65536 stays within Integer range for every Short, so this cannot overflow.
-        ' LoWord is added with its sign; for example, LoWord 2 and HiWord 1 give 65538 (&H10002).
-        Dim i As Integer = HiWord * 65536 + LoWord
+        ' HiWord * 65536 plus a word of 0 to 65535 stays within Integer range, so this cannot overflow.
+        ' LoWord is added as an unsigned word; for example, LoWord -1 and HiWord 1 give &H1FFFF.
+        Dim i As Integer = HiWord * 65536 + (LoWord And &HFFFF)
         Return i
     End Function
 
