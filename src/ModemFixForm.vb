@@ -13,8 +13,8 @@ Public Class ModemFixForm
     Private Sub ButtonGetOwner_Click(sender As Object, e As EventArgs) Handles ButtonGetOwner.Click
         Dim OldValue As IntPtr
         Dim ret As Integer
-        Dim AccountName As String = CStr("")
-        Dim DomainName As String = CStr("")
+        Dim AccountName As String = ""
+        Dim DomainName As String = ""
         ' Turns off WOW64 file system redirection for this thread so that a 32-bit process on
         ' 64-bit Windows reaches the real System32 instead of SysWOW64; every handler pairs this
         ' with a revert on the same OldValue.
@@ -193,8 +193,8 @@ Public Class ModemFixForm
         If Not Directory.Exists(Path.Combine(Application.StartupPath, "Win32")) Then
             Directory.CreateDirectory(Path.Combine(Application.StartupPath, "Win32"))
         End If
-        Dim accountname As String = CStr("")
-        Dim domainname As String = CStr("")
+        Dim accountname As String = ""
+        Dim domainname As String = ""
         ' Write log
         Dim s As String = "-------------------------"
         AddLog(s & Now.ToString & s)
@@ -266,7 +266,7 @@ Public Class ModemFixForm
         s = "-------------------------"
         AddLog(s & Now.ToString & s)
         AddLog("Replacing " & PathModemFile & " with new file.")
-        Dim PathNewModemFile As String = CStr("")
+        Dim PathNewModemFile As String = ""
         If bIs64bit Then
             PathNewModemFile = Path.Combine(Application.StartupPath, "x64\modem.sys")
         Else
@@ -312,7 +312,7 @@ Public Class ModemFixForm
         s = "-------------------------"
         AddLog(s & Now.ToString & s)
         AddLog("Copying catalog file with digital signature.")
-        Dim PathCatalogFile As String = CStr("")
+        Dim PathCatalogFile As String = ""
         Dim CatFiles() As String
         If bIs64bit Then
             CatFiles = Directory.GetFiles(Path.Combine(Application.StartupPath, "x64"), "*.cat")
