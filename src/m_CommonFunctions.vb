@@ -133,8 +133,7 @@ Friend Module m_CommonFunctions
     Public Function MAKELONG(ByVal LoWord As Short, ByVal HiWord As Short) As Integer
         ' HiWord * 65536 plus a word of 0 to 65535 stays within Integer range, so this cannot overflow.
         ' LoWord is added as an unsigned word; for example, LoWord -1 and HiWord 1 give &H1FFFF.
-        Dim i As Integer = HiWord * 65536 + (LoWord And &HFFFF)
-        Return i
+        Return HiWord * 65536 + (LoWord And &HFFFF)
     End Function
 
 #End Region
