@@ -326,7 +326,7 @@ Friend Module m_DevInstall
 
         ' Get the first device in the set of devices with the given CLSID
         StrGUID = vbNullString
-        hDevInfo = SetupDiGetClassDevs(MyGUID, StrGUID, 0, DIGCF_PROFILE Or DIGCF_DEVICEINTERFACE)
+        hDevInfo = SetupDiGetClassDevs(MyGUID, StrGUID, IntPtr.Zero, DIGCF_PROFILE Or DIGCF_DEVICEINTERFACE)
 
         If (hDevInfo = INVALID_HANDLE_VALUE) Then
             AddLog("  Calling SetupDiGetClassDevs... Failed: " & RaiseAPIErrorByNumber(Err.LastDllError))
