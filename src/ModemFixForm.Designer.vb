@@ -39,7 +39,7 @@ Partial Class ModemFixForm
         Me.ButtonCopyModemSys = New System.Windows.Forms.Button()
         Me.TextBoxCatalogFolder = New System.Windows.Forms.TextBox()
         Me.TextBoxCatalogFile = New System.Windows.Forms.TextBox()
-        Me.LabelCataloFile = New System.Windows.Forms.Label()
+        Me.LabelCatalogFile = New System.Windows.Forms.Label()
         Me.LabelCatalogFolder = New System.Windows.Forms.Label()
         Me.ButtonGetCatalogName = New System.Windows.Forms.Button()
         Me.ButtonCopyCatalog = New System.Windows.Forms.Button()
@@ -188,14 +188,14 @@ Partial Class ModemFixForm
         Me.TextBoxCatalogFile.Size = New System.Drawing.Size(450, 23)
         Me.TextBoxCatalogFile.TabIndex = 15
         '
-        'LabelCataloFile
+        'LabelCatalogFile
         '
-        Me.LabelCataloFile.AutoSize = True
-        Me.LabelCataloFile.Location = New System.Drawing.Point(23, 324)
-        Me.LabelCataloFile.Name = "LabelCataloFile"
-        Me.LabelCataloFile.Size = New System.Drawing.Size(107, 15)
-        Me.LabelCataloFile.TabIndex = 16
-        Me.LabelCataloFile.Text = "Catalog File Name:"
+        Me.LabelCatalogFile.AutoSize = True
+        Me.LabelCatalogFile.Location = New System.Drawing.Point(23, 324)
+        Me.LabelCatalogFile.Name = "LabelCatalogFile"
+        Me.LabelCatalogFile.Size = New System.Drawing.Size(107, 15)
+        Me.LabelCatalogFile.TabIndex = 16
+        Me.LabelCatalogFile.Text = "Catalog File Name:"
         '
         'LabelCatalogFolder
         '
@@ -277,7 +277,7 @@ Partial Class ModemFixForm
         Me.PanelTests.Controls.Add(Me.LabelOwnerAccount)
         Me.PanelTests.Controls.Add(Me.LabelCatalogFolder)
         Me.PanelTests.Controls.Add(Me.TextBoxOwnerAccount)
-        Me.PanelTests.Controls.Add(Me.LabelCataloFile)
+        Me.PanelTests.Controls.Add(Me.LabelCatalogFile)
         Me.PanelTests.Controls.Add(Me.ButtonOwnerBack)
         Me.PanelTests.Controls.Add(Me.TextBoxCatalogFile)
         Me.PanelTests.Controls.Add(Me.ButtonFullAccess)
@@ -326,7 +326,7 @@ Partial Class ModemFixForm
     Friend WithEvents ButtonCopyModemSys As Button
     Friend WithEvents TextBoxCatalogFolder As TextBox
     Friend WithEvents TextBoxCatalogFile As TextBox
-    Friend WithEvents LabelCataloFile As Label
+    Friend WithEvents LabelCatalogFile As Label
     Friend WithEvents LabelCatalogFolder As Label
     Friend WithEvents ButtonGetCatalogName As Button
     Friend WithEvents ButtonCopyCatalog As Button
